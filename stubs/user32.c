@@ -21,6 +21,7 @@ int GdipDisposeImage(void *image);
 
 static Display *dpy;
 static XErrorHandler saved;
+static int depth; /* calls under way: the enumerations call back into the others */
 
 /* A window may be gone by the time it is asked about: its X errors are ignored, not fatal. */
 static int ignore_error(Display *d, XErrorEvent *e) { return 0; }
@@ -29,14 +30,16 @@ static int begin(void)
 {
     if (!dpy && !(dpy = XOpenDisplay(NULL)))
         return 0;
-    saved = XSetErrorHandler(ignore_error);
+    if (!depth++)
+        saved = XSetErrorHandler(ignore_error);
     return 1;
 }
 
 static void end(void)
 {
     XSync(dpy, False);
-    XSetErrorHandler(saved);
+    if (!--depth)
+        XSetErrorHandler(saved);
 }
 
 static int copy_text(char *buf, const char *text, int cch)
