@@ -1,9 +1,9 @@
 /* Stand-in for avifil32.dll, which Windows alone has: the AVIFile calls that AVI_APIs declares.
    It writes a real AVI (RIFF) file with one video stream. It has no compressors: a compressed
    stream is the source stream itself, its handler none or 'DIB ', and each frame is stored as
-   given, an uncompressed DIB chunk that is a key frame. AVISaveOptions, a dialog on Windows, answers with its one choice,
-   full frames ('DIB '). A file handle is a small number, and a stream is its file's handle. The
-   host is taken to be little-endian, as the file format is. */
+   given, an uncompressed DIB chunk that is a key frame. AVISaveOptions, a dialog on Windows,
+   answers with its one choice, full frames ('DIB '). A file handle is a small number, and a
+   stream is its file's handle. The host is taken to be little-endian, as the file format is. */
 #include <stdint.h>
 #include <stdio.h>
 #include <stdlib.h>
@@ -161,7 +161,7 @@ int AVIFileRelease(int ppfile)
 {
     AviFile *avi = lookup(ppfile);
     FILE *f;
-    uint32_t i, movi_end, rate, scale;
+    uint32_t i, movi_end, file_end, rate, scale;
     if (!avi)
         return 0;
     f = avi->file;
@@ -183,9 +183,9 @@ int AVIFileRelease(int ppfile)
     }
     rate = avi->info.dwRate ? avi->info.dwRate : 1;
     scale = avi->info.dwScale ? avi->info.dwScale : 1;
-    i = (uint32_t)ftell(f);
+    file_end = (uint32_t)ftell(f);
     fseek(f, 0, SEEK_SET);
-    chunk(f, "RIFF", i - 8);
+    chunk(f, "RIFF", file_end - 8);
     fwrite("AVI ", 1, 4, f);
     list(f, "hdrl", 192);
     chunk(f, "avih", 56);
