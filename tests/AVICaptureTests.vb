@@ -48,4 +48,21 @@ Public Class AVICaptureTests
         Assert.Equal({CByte(255), CByte(0), CByte(0)}, bData.Take(3))
         Assert.Equal({CByte(0), CByte(0), CByte(255)}, bData.Skip(304 * 49).Take(3))
     End Sub
+
+    <Fact>
+    Public Sub closingTwiceLeavesANewerCaptureWriting()
+        Dim strFirst As String = Path.GetTempFileName(), strSecond As String = Path.GetTempFileName()
+        Dim oFirst As New AVICapture.AVICapture(strFirst, 10, 8, 8, _uCODEC)
+        oFirst.closeAVI()
+        Dim oSecond As New AVICapture.AVICapture(strSecond, 10, 8, 8, _uCODEC)
+        oFirst.closeAVI()
+        Using bFrame As New Bitmap(8, 8, Imaging.PixelFormat.Format24bppRgb)
+            oSecond.addFrame(bFrame)
+        End Using
+        oSecond.closeAVI()
+        Dim aviFile As New AviHeader(strSecond)
+        File.Delete(strFirst)
+        File.Delete(strSecond)
+        Assert.Equal(1, aviFile.Frames)
+    End Sub
 End Class

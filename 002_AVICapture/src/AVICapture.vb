@@ -21,7 +21,7 @@ Public Class AVICapture
     Private _strCaptureFileName As String
     ''' <summary>
     ''' The AVIFile handle from AVIFileOpenW; zero means no file is open, and closeAVI then skips
-    ''' releasing it.
+    ''' releasing it and AVIFileExit.
     ''' </summary>
     Private _iAVIFileHandle As Int32
 
@@ -89,6 +89,7 @@ Public Class AVICapture
                                           ImageLockMode.ReadOnly, PixelFormat.Format24bppRgb)
         _iFrameStride = bdFrame.Stride
         bFrame.UnlockBits(bdFrame)
+        bFrame.Dispose()
 
         ' AVIFileInit must come before any other AVIFile call; closeAVI balances it with
         ' AVIFileExit.
@@ -96,6 +97,7 @@ Public Class AVICapture
         iResult = AVI_APIs.AVIFileOpenW(_iAVIFileHandle, _strCaptureFileName, AVI_APIs.OF_CREATE Or AVI_APIs.OF_WRITE, 0)
 
         If iResult <> 0 Then
+            AVI_APIs.AVIFileExit()
             Throw New AVICaptureException("Failed to open AVI file.", iResult)
         End If
 
@@ -243,6 +245,7 @@ Public Class AVICapture
                 End If
             End If
         Catch ex As Exception
+            Throw New AVICaptureException("SetFormat failed: " & ex.Message)
         End Try
 
     End Sub
@@ -250,19 +253,22 @@ Public Class AVICapture
     Public Sub closeAVI()
         Try
             ' Release order is compressed stream, then source stream, then file, then AVIFileExit.
+            ' Each handle is cleared once released, so a second call releases nothing again.
             If _iAVICompressedStreamPtr <> IntPtr.Zero Then
                 AVI_APIs.AVIStreamRelease(_iAVICompressedStreamPtr)
+                _iAVICompressedStreamPtr = IntPtr.Zero
             End If
 
             If _iAVIUncompressedStreamPtr <> IntPtr.Zero Then
                 AVI_APIs.AVIStreamRelease(_iAVIUncompressedStreamPtr)
+                _iAVIUncompressedStreamPtr = IntPtr.Zero
             End If
 
             If _iAVIFileHandle <> 0 Then
                 AVI_APIs.AVIFileRelease(_iAVIFileHandle)
+                _iAVIFileHandle = 0
+                AVI_APIs.AVIFileExit()
             End If
-
-            AVI_APIs.AVIFileExit()
 
         Catch ex As Exception
             Throw New AVICaptureException("Close AVI failed: " & ex.Message)
@@ -287,7 +293,8 @@ Public Class AVICapture
                                         _iAVIUncompressedStreamPtr, _
                                         AVICOMPRESSOPTIONS_)
 
-            AVI_APIs.AVISaveOptionsFree(1, AVICOMPRESSOPTIONS_)
+            ' The options are not freed with AVISaveOptionsFree: the caller passes them, format and
+            ' parameters included, to AVIMakeCompressedStream when it records.
 
             ' This closes the file and ends AVIFile use, so this instance cannot write frames
             ' afterwards.
@@ -296,6 +303,7 @@ Public Class AVICapture
             Return AVICOMPRESSOPTIONS_
 
         Catch ex As Exception
+            closeAVI()
         End Try
 
         Return Nothing
