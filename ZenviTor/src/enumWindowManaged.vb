@@ -84,18 +84,18 @@ Public Class enumWindowManaged
     Private Function filterEnum(hWnd As IntPtr, lParam As Integer) As Boolean
         ' Titles and class names longer than 254 characters are cut off, so longer filter text
         ' never matches.
-        Dim strWindowText As StringBuilder = New StringBuilder(STRING_BUFFER_LENGTH)
-        Dim strClassName As StringBuilder = New StringBuilder(STRING_BUFFER_LENGTH)
+        Dim sbWindowText As StringBuilder = New StringBuilder(STRING_BUFFER_LENGTH)
+        Dim sbClassName As StringBuilder = New StringBuilder(STRING_BUFFER_LENGTH)
 
-        GetWindowText(hWnd, strWindowText, STRING_BUFFER_LENGTH)
-        GetClassName(hWnd, strClassName, STRING_BUFFER_LENGTH)
+        GetWindowText(hWnd, sbWindowText, STRING_BUFFER_LENGTH)
+        GetClassName(hWnd, sbClassName, STRING_BUFFER_LENGTH)
 
-        Dim str1 As String = strWindowText.ToString
-        Dim str2 As String = strClassName.ToString
+        Dim strWindowText As String = sbWindowText.ToString
+        Dim strClassName As String = sbClassName.ToString
 
         ' Both sides are lowered so the match ignores case.
-        If str2.ToLower.IndexOf(_strClassName.ToLower) <> -1 Then
-            If str1.ToLower.IndexOf(_strWindowText.ToLower) <> -1 Then
+        If strClassName.ToLower.IndexOf(_strClassName.ToLower) <> -1 Then
+            If strWindowText.ToLower.IndexOf(_strWindowText.ToLower) <> -1 Then
                 If _bListOnlyVisable = True Then
                     If IsWindowVisible(hWnd) Then
                         ' With child search on, a matching top-level window is not reported
@@ -103,18 +103,18 @@ Public Class enumWindowManaged
                         If _bEnumChild Then
                             ' Must be set before the child walk, because each child match reports
                             ' this parent title rather than its own.
-                            _strParentWindowText = str1
+                            _strParentWindowText = strWindowText
                             getEnumChildWindows(hWnd)
                         Else
-                            RaiseEvent ReturnProcess(hWnd, str1)
+                            RaiseEvent ReturnProcess(hWnd, strWindowText)
                         End If
                     End If
                 Else
                     If _bEnumChild Then
-                        _strParentWindowText = str1
+                        _strParentWindowText = strWindowText
                         getEnumChildWindows(hWnd)
                     Else
-                        RaiseEvent ReturnProcess(hWnd, str1)
+                        RaiseEvent ReturnProcess(hWnd, strWindowText)
                     End If
                 End If
             End If
@@ -129,17 +129,17 @@ Public Class enumWindowManaged
         EnumChildWindows(hWnd, AddressOf Me.filterChildEnum, 0)
     End Sub
     Private Function filterChildEnum(hWnd As IntPtr, lParam As Integer) As Boolean
-        Dim strWindowText As StringBuilder = New StringBuilder(STRING_BUFFER_LENGTH)
-        Dim strClassName As StringBuilder = New StringBuilder(STRING_BUFFER_LENGTH)
+        Dim sbWindowText As StringBuilder = New StringBuilder(STRING_BUFFER_LENGTH)
+        Dim sbClassName As StringBuilder = New StringBuilder(STRING_BUFFER_LENGTH)
 
-        GetWindowText(hWnd, strWindowText, STRING_BUFFER_LENGTH)
-        GetClassName(hWnd, strClassName, STRING_BUFFER_LENGTH)
+        GetWindowText(hWnd, sbWindowText, STRING_BUFFER_LENGTH)
+        GetClassName(hWnd, sbClassName, STRING_BUFFER_LENGTH)
 
-        Dim str1 As String = strWindowText.ToString
-        Dim str2 As String = strClassName.ToString
+        Dim strWindowText As String = sbWindowText.ToString
+        Dim strClassName As String = sbClassName.ToString
 
-        If str2.ToLower.IndexOf(_strSubClassName.ToLower) <> -1 Then
-            If str1.ToLower.IndexOf(_strSubWindowText.ToLower) <> -1 Then
+        If strClassName.ToLower.IndexOf(_strSubClassName.ToLower) <> -1 Then
+            If strWindowText.ToLower.IndexOf(_strSubWindowText.ToLower) <> -1 Then
                 If _bListOnlyVisable = True Then
                     ' Children are also checked for visibility when only visible windows are
                     ' listed.
