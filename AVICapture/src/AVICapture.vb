@@ -282,16 +282,16 @@ Public Class AVICapture
             createStream()
 
             'load the codec dialogue
-            Dim AVICOMPRESSOPTIONS_ As New AVI_APIs.AVICOMPRESSOPTIONS_CLASS
-            AVICOMPRESSOPTIONS_.fccType = _iFCCType
-            AVICOMPRESSOPTIONS_.lpParms = IntPtr.Zero
-            AVICOMPRESSOPTIONS_.lpFormat = IntPtr.Zero
+            Dim uCODEC As New AVI_APIs.AVICOMPRESSOPTIONS_CLASS
+            uCODEC.fccType = _iFCCType
+            uCODEC.lpParms = IntPtr.Zero
+            uCODEC.lpFormat = IntPtr.Zero
 
             AVI_APIs.AVISaveOptions(IntPtr.Zero, _
                                         AVI_APIs.ICMF_CHOOSE_KEYFRAME + AVI_APIs.ICMF_CHOOSE_DATARATE, _
                                         1, _
                                         _iAVIUncompressedStreamPtr, _
-                                        AVICOMPRESSOPTIONS_)
+                                        uCODEC)
 
             ' The options are not freed with AVISaveOptionsFree: the caller passes them, format and
             ' parameters included, to AVIMakeCompressedStream when it records.
@@ -300,7 +300,7 @@ Public Class AVICapture
             ' afterwards.
             closeAVI()
 
-            Return AVICOMPRESSOPTIONS_
+            Return uCODEC
 
         Catch ex As Exception
             closeAVI()
